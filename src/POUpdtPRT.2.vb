@@ -25,7 +25,7 @@ Partial Public Class POUpdtPRT
     ''' lines, rebuilds the stock rows and posts the ledger links. Any failed step shows a message
     ''' and stops, leaving the form as it is.
     ''' </summary>
-    Private Sub cmdsav_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdsav_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSav.Click
         Dim dr1 As DataTable
         Dim mInsStr As String
         Dim LR As Integer

@@ -5,14 +5,14 @@ Partial Public Class POUpdtPRT
     Dim mlocadesc_defa As String
 
 #Region " cancel button "
-    Private Sub cmdrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRev.Click
         ' Both flags are reset before InitReco so the record is reloaded in view mode.
         CurRec = Nothing : AddMode = Nothing : InitReco()
     End Sub
 #End Region
 
 #Region " Main Buttons [ Find, Next, Prev ] "
-    Private Sub cmdFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdFind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFind.Click
         TabControl1.SelectedTab = TabPage1 ''set the focus on main page
         Dim FetchResult As String = ""
 
@@ -25,7 +25,7 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub cmdPrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrev.Click
         TabControl1.SelectedTab = TabPage1 ''set the focus on main page
         Dim FetchResult As String = ""
         Dim mDt As DataTable
@@ -55,7 +55,7 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub cmdNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNext.Click
         TabControl1.SelectedTab = TabPage1 ''set the focus on main page
         Dim FetchResult As String = ""
         Dim mDt As DataTable
@@ -83,7 +83,7 @@ Partial Public Class POUpdtPRT
 #End Region
 
 #Region " Total Calculations etc... "
-    Private Sub cartamnt_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cartamnt_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cartamnt.TextChanged
         ' Totals are recalculated only while adding or editing; after Nothing is assigned AddMode
         ' is 0 and nothing runs.
         If AddMode >= 1 Then
@@ -93,14 +93,14 @@ Partial Public Class POUpdtPRT
 #End Region
 
 #Region " Received From / By Code "
-    Private Sub h_corrcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub h_corrcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles h_corrcode.Click
         If AddMode >= 1 Then
             corrcode.Text = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
             corrcode.Focus()
         End If
     End Sub
 
-    Private Sub corrcode_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub corrcode_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles corrcode.KeyDown
         If AddMode >= 1 Then
             If e.KeyCode = Keys.F2 Then
                 corrcode.Text = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
@@ -109,7 +109,7 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub corrcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub corrcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles corrcode.LostFocus
         Dim mDt As DataTable
         If AddMode >= 1 Then
             ' Only the name is cleared up front; address and phone keep their old values unless a
@@ -134,7 +134,7 @@ Partial Public Class POUpdtPRT
 #End Region
 
 #Region " Form Resize Code "
-    Private Sub OEUpdtSLS_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OEUpdtSLS_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Resize can fire while the panels have no usable size, and any failing assignment is
         ' skipped instead of raising.
         On Error Resume Next          'NOTE: If any error comes at runtime then it will automatically skips the error line and continues from next line
@@ -153,7 +153,7 @@ Partial Public Class POUpdtPRT
 #End Region
 
 #Region " D2 Module Functions "
-    Private Sub BAdd1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BAdd1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BAdd1.Click
         On Error Resume Next          'NOTE: If any error comes at runtime then it will automatically skips the error line and continues from next line
         With DataGridView1
             ' The row count plus one becomes the first cell, the line number; with 3 rows the new
@@ -166,7 +166,7 @@ Partial Public Class POUpdtPRT
         DataGridView1.Focus()
     End Sub
 
-    Private Sub BDel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BDel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BDel1.Click
         On Error Resume Next          'NOTE: If any error comes at runtime then it will automatically skips the error line and continues from next line
         ' The new row placeholder cannot be removed, and a missing current row is skipped by the
         ' error handler.

@@ -54,7 +54,7 @@ Partial Public Class POUpdtPRT
         Next i
     End Sub
 
-    Private Sub DataGridView1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DataGridView1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DataGridView1.Click
         ' Errors such as having no current row are skipped, so a click never raises.
         On Error Resume Next
         ' AddMode below 1 means view only; picking, editing and F2 are ignored.
@@ -66,20 +66,20 @@ Partial Public Class POUpdtPRT
         On Error GoTo 0
     End Sub
 
-    Private Sub DataGridView1_DataError(ByVal sender As Object, ByVal e As DataGridViewDataErrorEventArgs)
+    Private Sub DataGridView1_DataError(ByVal sender As Object, ByVal e As DataGridViewDataErrorEventArgs) Handles DataGridView1.DataError
         ' Handling the error suppresses the grid's default error dialog.
         e.Cancel = True
     End Sub
-    Private Sub DataGridView1_CellClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub DataGridView1_CellClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
         If AddMode < 1 Then Exit Sub
         Datagridupdate1(e.RowIndex, False, False)
     End Sub
-    Private Sub DataGridView1_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub DataGridView1_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellEndEdit
         If AddMode < 1 Then Exit Sub
         Datagridupdate1(e.RowIndex, False, True)
     End Sub
 
-    Private Sub DataGridView1_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub DataGridView1_KeyDown(sender As Object, e As KeyEventArgs) Handles DataGridView1.KeyDown
         If AddMode < 1 Then Exit Sub
         Select Case e.KeyCode
             Case Keys.F2
@@ -88,7 +88,7 @@ Partial Public Class POUpdtPRT
         End Select
     End Sub
 
-    Private Sub DataGridView1_UserDeletedRow(sender As Object, e As System.Windows.Forms.DataGridViewRowEventArgs)
+    Private Sub DataGridView1_UserDeletedRow(sender As Object, e As System.Windows.Forms.DataGridViewRowEventArgs) Handles DataGridView1.UserDeletedRow
         ' Totals are recomputed after a deletion whatever the mode, so they never include the
         ' removed line.
         RefrTotal()

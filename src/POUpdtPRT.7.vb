@@ -111,11 +111,11 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub ExitToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExitToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem2.Click
         Me.Close()
     End Sub
 
-    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
 
@@ -177,7 +177,7 @@ Partial Public Class POUpdtPRT
         On Error GoTo 0
     End Sub
 
-    Private Sub cmdSwBranch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdSwBranch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSwBranch.Click
         ' The branch can only be switched outside add mode. An empty pick keeps the current
         ' branch.
         If AddMode <= vbEmpty Then
@@ -207,19 +207,19 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub invdiscp_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub invdiscp_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles invdiscp.TextChanged
         If AddMode >= vbNull Then
             RefrTotal()
         End If
     End Sub
 
-    Private Sub invdisca_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub invdisca_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles invdisca.TextChanged
         If AddMode >= vbNull Then
             RefrTotal()
         End If
     End Sub
 
-    Private Sub cmdCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCopy.Click
         Me.TabControl1.SelectedTab = TabPage1
         ' Only browse mode starts a new record; ActiForm runs either way.
         If AddMode = vbEmpty Then 'hndl_add mode
@@ -232,14 +232,14 @@ Partial Public Class POUpdtPRT
         ActiForm()
     End Sub
 
-    Private Sub h_cartcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub h_cartcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles h_cartcode.Click
         If AddMode >= vbNull Then
             cartcode.Text = HelpShow("acctcode", Me.Name, cartcode.Text, "acctcode", brancode.Text, "")
             cartcode.Focus()
         End If
     End Sub
 
-    Private Sub cartcode_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub cartcode_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cartcode.KeyDown
         If AddMode < vbNull Then
             Exit Sub
         End If
@@ -250,7 +250,7 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub cartcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cartcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles cartcode.LostFocus
         cartdesc.Text = ""
         If Len(Trim(cartcode.Text)) <> 0 Then
             Dim mTable As DataTable
@@ -269,7 +269,7 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub cmdPrintSLS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrintSLS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click
         Me.TabControl1.SelectedTab = TabPage1
         Me.Cursor = Cursors.AppStarting
         Dim RptForm As ShowHTMLRpt

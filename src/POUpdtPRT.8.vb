@@ -592,15 +592,15 @@ Partial Public Class POUpdtPRT
         Return content
     End Function
 
-    Private Sub cmdext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExt.Click
         Me.Close()
     End Sub
 
-    Private Sub MenuStrip_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub MenuStrip_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles MenuStrip.ItemClicked
 
     End Sub
 
-    Private Sub GridStock_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub GridStock_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles GridStock.CellContentClick
 
     End Sub
 
@@ -608,7 +608,7 @@ Partial Public Class POUpdtPRT
     ''' Copies the batch number, MRP, expiry and both batch ids of the double-clicked stock row into
     ''' the current line of the invoice grid.
     ''' </summary>
-    Private Sub GridStock_CellDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub GridStock_CellDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles GridStock.CellDoubleClick
         Dim itembatchno As String
         Dim ExpDate As String
         Dim MrpRate As Double

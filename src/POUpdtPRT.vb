@@ -259,7 +259,7 @@ Partial Public Class POUpdtPRT
         End If
 
     End Sub
-    Private Sub cmdNew_Click(sender As Object, e As EventArgs)
+    Private Sub cmdNew_Click(sender As Object, e As EventArgs) Handles cmdNew.Click
 
         TabControl1.SelectedTab = TabPage1
 
@@ -275,7 +275,7 @@ Partial Public Class POUpdtPRT
     End Sub
 
 
-    Private Sub cmdEdt_Click(sender As Object, e As EventArgs)
+    Private Sub cmdEdt_Click(sender As Object, e As EventArgs) Handles cmdEdt.Click
 
         TabControl1.SelectedTab = TabPage1
 
@@ -304,7 +304,7 @@ Partial Public Class POUpdtPRT
         ActiForm()
     End Sub
 
-    Private Sub cmdDel_Click(sender As Object, e As EventArgs)
+    Private Sub cmdDel_Click(sender As Object, e As EventArgs) Handles cmdDel.Click
 
 
         TabControl1.SelectedTab = TabPage1
