@@ -155,6 +155,7 @@ Partial Public Class POUpdtPRT
             mQuery = mQuery & "invdisca=" & Val(invdisca.Text) & ","
             mQuery = mQuery & "invdiscp=" & Val(invdiscp.Text) & ","
             mQuery = mQuery & "remarks='" & SqlText(Trim(Replace(remarks.Text, "'", ""))) & "',"
+            mQuery = mQuery & "refno='" & SqlText(Trim(refno.Text)) & "',"
 
 
             mQuery = mQuery & "vochseqno=21,"

@@ -1,7 +1,7 @@
 Partial Public Class POUpdtPRT
     Inherits System.Windows.Forms.Form
 
-    Dim mlocacode_defa As Double
+    Dim mlocacode_defa As String
     Dim mlocadesc_defa As String
 
 #Region " cancel button "

@@ -125,14 +125,14 @@ Partial Public Class POUpdtPRT
         Dim cTable As DataTable
         ' Inward costqty counts as positive and consumption qty as negative, so the sum per batch
         ' is the balance on hand.
-        mQuery = "select dt.itembatchno,dt.mrprate,dt.expdate,dt.batchid,dt.sysbatchid,sum(isnull(dt.Stock,0)) as Stock,x.costrate from ("
-        mQuery = mQuery & "select a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid,sum(isnull(a.costqty,0)) as Stock "
+        mQuery = "select dt.itembatchno,dt.mrprate,dt.expdate,dt.batchid,dt.sysbatchid,sum(ifnull(dt.Stock,0)) as Stock,x.costrate from ("
+        mQuery = mQuery & "select a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid,sum(ifnull(a.costqty,0)) as Stock "
         mQuery = mQuery & "from ictraninw" & sYearTag & " a "
         ' Val turns the item code into a number, so non-numeric text looks up item 0.
         mQuery = mQuery & "where (a.iscancel is null or a.iscancel<=0) and a.itemcode=" & Val(itemcode.Text) & " "
         mQuery = mQuery & "group by a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid "
         mQuery = mQuery & "union all "
-        mQuery = mQuery & "select a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid,sum(isnull(a.qty,0)*-1) as Stock "
+        mQuery = mQuery & "select a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid,sum(ifnull(a.qty,0)*-1) as Stock "
         mQuery = mQuery & "from ictrancns" & sYearTag & " a "
         mQuery = mQuery & "where (a.iscancel is null or a.iscancel<=0) and a.itemcode=" & Val(itemcode.Text) & " "
         mQuery = mQuery & "group by a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid "
