@@ -90,7 +90,8 @@ CREATE TABLE icitems (
   inactive   INT
 );
 
--- Document lines (one row a line of a voucher).
+-- Document lines (one row a line of a voucher). A save writes the new lines beside the old ones,
+-- flagged cancelled, before it removes those: the line numbers are not unique.
 CREATE TABLE ictran (
   brancode INT NOT NULL,
   vochtype VARCHAR(5) NOT NULL,
@@ -129,7 +130,7 @@ CREATE TABLE ictran (
   crqty    DECIMAL(18,4),
   cramount DECIMAL(18,2),
   iscancel INT,
-  PRIMARY KEY (brancode, vochtype, vochno, tranno)
+  KEY (brancode, vochtype, vochno, tranno)
 );
 
 -- Stock drawn from the inward batches (rows of the returns and other issues).

@@ -69,12 +69,13 @@ Friend NotInheritable Class Screen
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Clicks a cell of a grid (the lines grid unless another is named).</summary>
+    ''' <summary>Clicks a cell of a grid (the lines grid unless another is named): CellClick, then Click.</summary>
     Public Sub ClickCell(ByVal row As Integer, ByVal column As String, Optional ByVal grid As DataGridView = Nothing)
         grid = If(grid, Form.DataGridView1)
         Dim cell As DataGridViewCell = grid.Rows(row).Cells(column)
         If grid Is Form.DataGridView1 Then grid.CurrentCell = cell
         Raise(grid, "OnCellClick", New DataGridViewCellEventArgs(cell.ColumnIndex, row))
+        Raise(grid, "OnClick", EventArgs.Empty)
     End Sub
 
     ''' <summary>Raises a control's event the way the control itself does, through its On... method.</summary>
