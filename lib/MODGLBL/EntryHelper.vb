@@ -78,23 +78,20 @@ Namespace EntryHelper
     Public Class NumericTextBoxCell
         Inherits DataGridViewTextBoxCell
 
-        Public Overrides ReadOnly Property EditType As Type
-            Get
-                Return GetType(NumericEditingControl)
-            End Get
-        End Property
-    End Class
+        Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
+            MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+            ' The text box editor is the text cells' own (Mono gives each cell its own, .NET shares
+            ' one among the columns), so the key filter looks at the column of the cell in edit.
+            RemoveHandler DataGridView.EditingControl.KeyPress, AddressOf TakeNumericKeys
+            AddHandler DataGridView.EditingControl.KeyPress, AddressOf TakeNumericKeys
+        End Sub
 
-    Public Class NumericEditingControl
-        Inherits DataGridViewTextBoxEditingControl
-
-        Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
-            Dim column = TryCast(EditingControlDataGridView.CurrentCell.OwningColumn, DataGridViewNumericTextBoxColumn)
-            Dim allowDecimal As Boolean = column IsNot Nothing AndAlso column.AllowDecimal
-            If Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) OrElse e.KeyChar = "-"c OrElse (e.KeyChar = "."c AndAlso allowDecimal)) Then
+        Private Shared Sub TakeNumericKeys(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+            Dim column = TryCast(CType(sender, IDataGridViewEditingControl).EditingControlDataGridView.CurrentCell.OwningColumn, DataGridViewNumericTextBoxColumn)
+            If column Is Nothing Then Return
+            If Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) OrElse e.KeyChar = "-"c OrElse (e.KeyChar = "."c AndAlso column.AllowDecimal)) Then
                 e.Handled = True
             End If
-            MyBase.OnKeyPress(e)
         End Sub
     End Class
 
