@@ -25,7 +25,7 @@ Friend NotInheritable Class Screen
         DialogTimer.Start()
     End Sub
 
-    Public Shared Sub ResetDatabase()
+    Private Shared Sub ResetDatabase()
         Program.LoadSettings()
         For Each script As String In {"schema.sql", "sample.sql"}
             Dim sql As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "db", script))
