@@ -17,8 +17,8 @@ Friend NotInheritable Class Screen
     Private WithEvents DialogTimer As New Timer With {.Interval = 50}
 
     Public Sub New()
-        ResetDatabase()
         Program.LoadSettings()
+        ResetDatabase()
         Form = New POUpdtPRT()
         Form.Show()
         Application.DoEvents()
@@ -26,7 +26,6 @@ Friend NotInheritable Class Screen
     End Sub
 
     Private Shared Sub ResetDatabase()
-        Program.LoadSettings()
         For Each script As String In {"schema.sql", "sample.sql"}
             Dim sql As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "db", script))
             Assert.Equal("", exec_sql(dsnCompType, dsnCompStr, sql))
