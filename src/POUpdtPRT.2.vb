@@ -118,14 +118,14 @@ Partial Public Class POUpdtPRT
 
         ' The header row is inserted with only its key and audit fields when it does not exist
         ' yet. The update below fills in the rest for both new and existing documents.
-        If check_tranexist(dsnCompType, dsnCompStr, "glmast", mQuery) = True Then
+        If check_tranexist(dsnCompType, dsnCompStr, "glmast" & sYearTag, mQuery) = True Then
         Else
-            mQuery = "Insert Into glmast(brancode,vochtype,vochno,"
+            mQuery = "Insert Into glmast" & sYearTag & "(brancode,vochtype,vochno,"
             mQuery = mQuery & "iscancel,cancuser,cancdttm,entruser,entrdttm) "
 
             mQuery = mQuery & "Values(" & Val(brancode.Text) & ",'" & SqlText(vochtype.Text) & "',"
             mQuery = mQuery & "'" & SqlText(Trim(vochno.Text)) & "',"
-            mQuery = mQuery & "0,'','','" & sUserId & "','" & Format(Now, "yyyyMMdd hh:mm") & "'"
+            mQuery = mQuery & "0,'','','" & sUserId & "','" & Format(Now, "yyyyMMdd HH:mm") & "'"
             mQuery = mQuery & ")"
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
             If Len(Trim(mErrMessage)) <= 0 Then
@@ -164,7 +164,7 @@ Partial Public Class POUpdtPRT
 
             mQuery = mQuery & "iscancel=0,cancuser='',cancdttm='',"
             mQuery = mQuery & "updtuser='" & sUserId & "',"
-            mQuery = mQuery & "updtdttm='" & Format$(Now, "yyyy/MM/dd hh:mm") & "' "
+            mQuery = mQuery & "updtdttm='" & Format$(Now, "yyyy/MM/dd HH:mm") & "' "
             mQuery = mQuery & "where brancode=" & Val(brancode.Text) & " and vochtype='" & SqlText(vochtype.Text) & "' "
             mQuery = mQuery & "and vochno='" & SqlText(vochno.Text) & "' "
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
@@ -210,15 +210,15 @@ Partial Public Class POUpdtPRT
                     ' and so on.
                     mtranno = mtranno + 1
                     ' batchid is the trimmed item code and expiry joined by an underscore.
-                    mitemdocs = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Trim(DataGridView1.Rows(LR).Cells("expdate").Value)
+                    mitemdocs = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Trim(IIf(IsDBNull(DataGridView1.Rows(LR).Cells("expdate").Value), "", DataGridView1.Rows(LR).Cells("expdate").Value))
 
                     mautogen = ""
                     ' An existing system batch id is kept. Otherwise one is built from the item
-                    ' code and the current time to the second.
+                    ' code, the current time to the second and the line number.
                     If IsDBNull(DataGridView1.Rows(LR).Cells("sysbatchid").Value) = True Then
-                        mautogen = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddhhmmss")
+                        mautogen = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddHHmmss") & "_" & mtranno
                     ElseIf Len(Trim(DataGridView1.Rows(LR).Cells("sysbatchid").Value)) <= 0 Then
-                        mautogen = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddhhmmss")
+                        mautogen = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddHHmmss") & "_" & mtranno
                     Else
                         mautogen = Trim(DataGridView1.Rows(LR).Cells("sysbatchid").Value)
                     End If
@@ -405,22 +405,24 @@ LoopLR:
         Else
 
             ' The stock rows for this document are deleted and rebuilt from its non-cancelled
-            ' lines, with costqty copied from qty. Errors in these two steps only show a message,
-            ' and the save carries on.
+            ' lines, with costqty copied from qty. An error in these two steps shows a message; the
+            ' rebuild runs only once the delete succeeded, and the save carries on.
             mQuery = "delete from ictrancns" & sYearTag & " where brancode=" & Val(brancode.Text) & " and vochtype='" & SqlText(vochtype.Text) & "' and "
             mQuery = mQuery & "vochno='" & SqlText(vochno.Text) & "' "
 
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
             If Len(Trim(mErrMessage)) > 0 Then MsgBox(mErrMessage)
 
-            mQuery = "insert into ictrancns(brancode,vochtype,vochno,vochdate,itemcode,itembatchno,mrprate,expdate,batchid,sysbatchid,qty,costqty,"
-            mQuery = mQuery & "stcktran,drcrsign,drcrtype,iscancel) "
-            mQuery = mQuery & "select a.brancode,a.vochtype,a.vochno,a.vochdate,a.itemcode,a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid,a.qty,a.qty,"
-            mQuery = mQuery & "a.stcktran,a.drcrsign,a.drcrtype,a.iscancel from "
-            mQuery = mQuery & "ictran a where (a.iscancel is null or a.iscancel<=0) and a.brancode=" & Val(brancode.Text) & " and "
-            mQuery = mQuery & "a.vochtype='" & SqlText(vochtype.Text) & "' and a.vochno='" & SqlText(vochno.Text) & "' "
-            mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
-            If Len(Trim(mErrMessage)) > 0 Then MsgBox(mErrMessage)
+            If Len(Trim(mErrMessage)) <= 0 Then
+                mQuery = "insert into ictrancns" & sYearTag & "(brancode,vochtype,vochno,vochdate,itemcode,itembatchno,mrprate,expdate,batchid,sysbatchid,qty,costqty,"
+                mQuery = mQuery & "stcktran,drcrsign,drcrtype,iscancel) "
+                mQuery = mQuery & "select a.brancode,a.vochtype,a.vochno,a.vochdate,a.itemcode,a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid,a.qty,a.qty,"
+                mQuery = mQuery & "a.stcktran,a.drcrsign,a.drcrtype,a.iscancel from "
+                mQuery = mQuery & "ictran" & sYearTag & " a where (a.iscancel is null or a.iscancel<=0) and a.brancode=" & Val(brancode.Text) & " and "
+                mQuery = mQuery & "a.vochtype='" & SqlText(vochtype.Text) & "' and a.vochno='" & SqlText(vochno.Text) & "' "
+                mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+                If Len(Trim(mErrMessage)) > 0 Then MsgBox(mErrMessage)
+            End If
 
             ' Whether the save succeeded is judged from mErrMessage after the ledger links are
             ' generated. On failure the entry stays on screen.

@@ -20,9 +20,9 @@ Partial Public Class POUpdtPRT
 
 
         mQuery = "select a.*,b.locadesc,c.itemdesc,c.pkngunit,c.itemexpiry "
-        mQuery = mQuery & "from ((ictran a "
-        mQuery = mQuery & "left join icloca b on b.brancode=a.brancode and b.locacode=a.locacode) "
-        mQuery = mQuery & "left join icitems c on c.itemcode=a.itemcode) "
+        mQuery = mQuery & "from ((ictran" & sYearTag & " a "
+        mQuery = mQuery & "left join icloca" & sYearTag & " b on b.brancode=a.brancode and b.locacode=a.locacode) "
+        mQuery = mQuery & "left join icitems" & sYearTag & " c on c.itemcode=a.itemcode) "
         ' Val turns blank or non-numeric branch text into 0, so the query then matches branch 0.
         mQuery = mQuery & "where a.brancode=" & Val(brancode.Text) & " "
         ' Backslashes are doubled because MySQL treats them as escapes in string literals, and

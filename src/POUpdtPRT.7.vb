@@ -137,7 +137,7 @@ Partial Public Class POUpdtPRT
         mQuery = mQuery & "where (a.iscancel is null or a.iscancel<=0) and a.itemcode=" & Val(itemcode.Text) & " "
         mQuery = mQuery & "group by a.itembatchno,a.mrprate,a.expdate,a.batchid,a.sysbatchid "
         mQuery = mQuery & ") dt "
-        mQuery = mQuery & "left join ictraninw x on x.sysbatchid=dt.sysbatchid "
+        mQuery = mQuery & "left join (select sysbatchid,max(costrate) as costrate from ictraninw" & sYearTag & " where (iscancel is null or iscancel<=0) group by sysbatchid) x on x.sysbatchid=dt.sysbatchid "
         mQuery = mQuery & "group by dt.itembatchno,dt.mrprate,dt.expdate,dt.batchid,dt.sysbatchid,x.costrate "
         ' Rows are sorted by expiry date, latest first, then by batch no, MRP, batchid and
         ' sysbatchid.

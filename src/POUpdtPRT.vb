@@ -284,8 +284,8 @@ Partial Public Class POUpdtPRT
             ' Counts live consumption rows in ictrancns whose sysbatchid belongs to this
             ' document's live ictraninw rows. Any count above zero blocks editing. An empty result
             ' or a null count lets the edit go ahead.
-            mQuery = "select count(*) as cnt from ictrancns where (iscancel is null or iscancel<=0) and "
-            mQuery = mQuery & "sysbatchid in(select x.sysbatchid from ictraninw x "
+            mQuery = "select count(*) as cnt from ictrancns" & sYearTag & " where (iscancel is null or iscancel<=0) and "
+            mQuery = mQuery & "sysbatchid in(select x.sysbatchid from ictraninw" & sYearTag & " x "
             mQuery = mQuery & "where (x.iscancel is null or x.iscancel<=0) and x.brancode=" & Val(brancode.Text) & " and "
             mQuery = mQuery & "x.vochtype='" & Replace(Trim(vochtype.Text), "'", "''") & "' and x.vochno='" & Replace(Trim(vochno.Text), "'", "''") & "' "
             mQuery = mQuery & ") "
@@ -314,8 +314,8 @@ Partial Public Class POUpdtPRT
             Dim lOldVouchDate As Date = vochdate.Value
             ' This is the same batch-usage check as in edit. A document whose stock batch has
             ' already been consumed is never cancelled.
-            mQuery = "select count(*) as cnt from ictrancns where (iscancel is null or iscancel<=0) and "
-            mQuery = mQuery & "sysbatchid in(select x.sysbatchid from ictraninw x "
+            mQuery = "select count(*) as cnt from ictrancns" & sYearTag & " where (iscancel is null or iscancel<=0) and "
+            mQuery = mQuery & "sysbatchid in(select x.sysbatchid from ictraninw" & sYearTag & " x "
             mQuery = mQuery & "where (x.iscancel is null or x.iscancel<=0) and x.brancode=" & Val(brancode.Text) & " and "
             mQuery = mQuery & "x.vochtype='" & Replace(Trim(vochtype.Text), "'", "''") & "' and x.vochno='" & Replace(Trim(vochno.Text), "'", "''") & "' "
             mQuery = mQuery & ") "
@@ -368,18 +368,20 @@ Partial Public Class POUpdtPRT
             End If
 
 
-            ' Removes the consumption rows recorded under this voucher.
-            mQuery = "delete from ictrancns" & sYearTag
-            mQuery = mQuery & " where brancode=" & Val(brancode.Text)
-            mQuery = mQuery & " and vochtype='" & Replace(vochtype.Text, "'", "''") & "' and vochno='" & Replace(vochno.Text, "'", "''") & "' "
-            mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+            ' Once the updates succeeded, removes the consumption rows recorded under this voucher.
+            If Len(Trim(mErrMessage)) <= 0 Then
+                mQuery = "delete from ictrancns" & sYearTag
+                mQuery = mQuery & " where brancode=" & Val(brancode.Text)
+                mQuery = mQuery & " and vochtype='" & Replace(vochtype.Text, "'", "''") & "' and vochno='" & Replace(vochno.Text, "'", "''") & "' "
+                mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+            End If
 
 
             If Len(Trim(mErrMessage)) > 0 Then MsgBox(mErrMessage)
 
-            ' Ledger links for the voucher are removed through RemoveGLLink using the raw text of
-            ' branch, type and number.
-            Call RemoveGLLink(brancode.Text, vochtype.Text, vochno.Text)
+            ' When nothing failed, ledger links for the voucher are removed through RemoveGLLink
+            ' using the raw text of branch, type and number.
+            If Len(Trim(mErrMessage)) <= 0 Then Call RemoveGLLink(brancode.Text, vochtype.Text, vochno.Text)
 
             ' On success, the voucher number is blanked and both modes reset to empty. InitReco
             ' then starts from a fresh view state rather than the cancelled record.

@@ -142,6 +142,12 @@ Public Class LinesTests
                 Assert.Equal("101_20271231", .Cells("batchid").Value)
                 Assert.Equal("101_20260110090000", .Cells("sysbatchid").Value)
             End With
+
+            ' A purchase that brought the same batch in on two lines: each inward row counts once.
+            exec_sql(dsnCompType, dsnCompStr, "insert into ictraninw(brancode,vochtype,vochno,itemcode,itembatchno,mrprate,expdate,batchid,sysbatchid,costqty,costrate,iscancel) values(1,'PUR','00000001',101,'B-101A',120,'20271231','101_20271231','101_20260110090000',20,95,0)")
+            s.ClickCell(0, "qty")
+            batches = CType(s.Form.GridStock.DataSource, DataTable)
+            Assert.Equal({40.0, 90.0}, batches.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("Stock"))).ToArray())
         End Using
     End Sub
 End Class

@@ -53,6 +53,31 @@ Public Class SaveTests
     End Sub
 
     <Fact>
+    Public Sub SaveWithAYearTagKeepsToTheYearTables()
+        Using s As New Screen
+            For Each table As String In {"glaccts", "glmast", "gltran", "icloca", "icitems", "ictran", "ictrancns", "ictraninw"}
+                Assert.Equal("", exec_sql(dsnCompType, dsnCompStr, "drop table if exists " & table & "2026; rename table " & table & " to " & table & "2026; create table " & table & " like " & table & "2026"))
+            Next
+            sYearTag = "2026"
+            Try
+                SaveReturn(s)
+                Assert.Empty(s.Messages)
+                Assert.Equal("Alpha Suppliers", Screen.Query("select prtyname from glmast2026 where vochno='00000001'").Rows(0)(0))
+                Assert.Equal(2, Count("ictrancns2026", "vochno='00000001'"))
+                Assert.Equal(0, Count("glmast") + Count("ictrancns"))
+                Assert.Equal(2, s.Form.DataGridView1.Rows.Count)
+                s.Click(s.Form.cmdEdt)
+                s.ClickCell(0, "qty")
+                Dim batch As DataRow = CType(s.Form.GridStock.DataSource, DataTable).Select("itembatchno='B-101A'")(0)
+                Assert.Equal(98.0, CDbl(batch("Stock")))
+                Assert.Equal(95.0, CDbl(batch("costrate")))
+            Finally
+                sYearTag = ""
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EachSaveCheckStopsTheSaveWithItsMessage()
         Dim cases As New List(Of Tuple(Of String, Action(Of Screen))) From {
             Tuple.Create(Of String, Action(Of Screen))("Document with Zero or Negative Quantity not acceptable, Document cannot be Saved!", Sub(s) s.NewDocument()),
@@ -150,6 +175,20 @@ Public Class SaveTests
             Assert.False(s.Form.cmdEdt.Enabled)
             Assert.False(s.Form.cmdDel.Enabled)
             Assert.False(s.Form.cmdPrint.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancelThatFailsKeepsTheStockAndLedgerRowsAndSaysSo()
+        Using s As New Screen
+            SaveReturn(s)
+            exec_sql(dsnCompType, dsnCompStr, "create trigger glmast_locked before update on glmast for each row signal sqlstate '45000' set message_text='glmast is locked'")
+            s.Answer(Screen.Reply(DialogResult.Yes))
+            s.Click(s.Form.cmdDel)
+            Assert.Equal("Cancellation Failed ...... glmast is locked", s.Messages.Last())
+            Assert.Equal(0, Count("glmast", "iscancel=1"))
+            Assert.Equal(2, Count("ictrancns"))
+            Assert.Equal(3, Count("gltran"))
         End Using
     End Sub
 
