@@ -95,7 +95,9 @@ Partial Public Class POUpdtPRT
 #Region " Received From / By Code "
     Private Sub h_corrcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles h_corrcode.Click
         If AddMode >= 1 Then
-            corrcode.Text = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
+            ' A blank pick (the list closed without a choice) keeps the code already entered.
+            Dim FetchCode As String = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
+            If Len(Trim(FetchCode)) > 0 Then corrcode.Text = FetchCode
             corrcode.Focus()
         End If
     End Sub
@@ -103,7 +105,8 @@ Partial Public Class POUpdtPRT
     Private Sub corrcode_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles corrcode.KeyDown
         If AddMode >= 1 Then
             If e.KeyCode = Keys.F2 Then
-                corrcode.Text = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
+                Dim FetchCode As String = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
+                If Len(Trim(FetchCode)) > 0 Then corrcode.Text = FetchCode
                 corrcode.Focus()
             End If
         End If
@@ -124,10 +127,11 @@ Partial Public Class POUpdtPRT
                     prtyname.Text = IIf(IsDBNull(mDt.Rows(0).Item("acctdesc")), "", mDt.Rows(0).Item("acctdesc"))
                     address.Text = IIf(IsDBNull(mDt.Rows(0).Item("address")), "", mDt.Rows(0).Item("address"))
                     telno.Text = IIf(IsDBNull(mDt.Rows(0).Item("telno")), "", mDt.Rows(0).Item("telno"))
+                ElseIf Len(Trim(corrcode.Text)) <> 0 And AddMode >= 1 Then
+                    ' No match: a message asks for a correct code. The box is not refocused, as that
+                    ' would leave it again at once and repeat the message.
+                    MsgBox("Invalid Code, Please re-enter correct one!")
                 End If
-            ElseIf Len(Trim(corrcode.Text)) <> 0 And AddMode >= 1 Then
-                MsgBox("Invalid Code, Please re-enter correct one!")
-                corrcode.Focus()
             End If
         End If
     End Sub

@@ -234,7 +234,9 @@ Partial Public Class POUpdtPRT
 
     Private Sub h_cartcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles h_cartcode.Click
         If AddMode >= vbNull Then
-            cartcode.Text = HelpShow("acctcode", Me.Name, cartcode.Text, "acctcode", brancode.Text, "")
+            ' A blank pick (the list closed without a choice) keeps the code already entered.
+            Dim FetchCode As String = HelpShow("acctcode", Me.Name, cartcode.Text, "acctcode", brancode.Text, "")
+            If Len(Trim(FetchCode)) > 0 Then cartcode.Text = FetchCode
             cartcode.Focus()
         End If
     End Sub
@@ -245,7 +247,8 @@ Partial Public Class POUpdtPRT
         End If
 
         If e.KeyCode = Keys.F2 Then
-            cartcode.Text = HelpShow("acctcode", Me.Name, cartcode.Text, "acctcode", brancode.Text, "")
+            Dim FetchCode As String = HelpShow("acctcode", Me.Name, cartcode.Text, "acctcode", brancode.Text, "")
+            If Len(Trim(FetchCode)) > 0 Then cartcode.Text = FetchCode
             cartcode.Focus()
         End If
     End Sub
@@ -257,14 +260,15 @@ Partial Public Class POUpdtPRT
             ' Single quotes in the code are doubled so they stay inside the SQL literal.
             mQuery = "Select * from glaccts" & sYearTag & " where brancode=" & Val(brancode.Text) & " and acctcode='" & cartcode.Text.Replace("'", "''") & "' "
             mTable = getData(dsnCompType, dsnCompStr, mQuery)
-            ' If no account matches in this branch, the description stays blank.
+            ' If no account matches in this branch, the description stays blank and, while adding,
+            ' a message asks for a correct code (the box is not refocused: that would leave it
+            ' again at once and repeat the message).
             If mTable.Rows.Count >= 1 Then
                 cartdesc.Text = IIf(IsDBNull(mTable.Rows(0)("acctdesc")) = True, "", mTable.Rows(0)("acctdesc"))
-            End If
-        Else
-            If Len(Trim(cartcode.Text)) <> 0 And AddMode >= vbNull Then
-                MsgBox("Invalid Code, Please re-enter correct one!")
-                cartcode.Focus()
+            Else
+                If Len(Trim(cartcode.Text)) <> 0 And AddMode >= vbNull Then
+                    MsgBox("Invalid Code, Please re-enter correct one!")
+                End If
             End If
         End If
     End Sub
@@ -281,6 +285,7 @@ Partial Public Class POUpdtPRT
         With RptForm
             .WebBrowser1.DocumentText = txt2Hide
             .ShowDialog()
+            .Dispose()
         End With
     End Sub
 

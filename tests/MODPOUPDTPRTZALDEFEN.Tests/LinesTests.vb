@@ -119,7 +119,11 @@ Public Class LinesTests
 
             s.Answer(Screen.Reply(DialogResult.Cancel))
             s.Form.h_corrcode.PerformClick()
-            Assert.Equal("", s.Form.corrcode.Text)
+            Assert.Equal("2002", s.Form.corrcode.Text)
+
+            s.Form.corrcode.Text = "9999"
+            s.Raise(s.Form.corrcode, "OnLostFocus", EventArgs.Empty)
+            Assert.Equal("Invalid Code, Please re-enter correct one!", s.Messages.Last())
         End Using
     End Sub
 

@@ -107,8 +107,9 @@ Friend NotInheritable Class Screen
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' The form goes first: a box that it still shows on its way out is answered too.
+        Form.Dispose()
         DialogTimer.Stop()
         DialogTimer.Dispose()
-        Form.Dispose()
     End Sub
 End Class
