@@ -127,7 +127,7 @@ Partial Public Class POUpdtPRT
                     prtyname.Text = IIf(IsDBNull(mDt.Rows(0).Item("acctdesc")), "", mDt.Rows(0).Item("acctdesc"))
                     address.Text = IIf(IsDBNull(mDt.Rows(0).Item("address")), "", mDt.Rows(0).Item("address"))
                     telno.Text = IIf(IsDBNull(mDt.Rows(0).Item("telno")), "", mDt.Rows(0).Item("telno"))
-                ElseIf Len(Trim(corrcode.Text)) <> 0 And AddMode >= 1 Then
+                Else
                     ' No match: a message asks for a correct code. The box is not refocused, as that
                     ' would leave it again at once and repeat the message.
                     MsgBox("Invalid Code, Please re-enter correct one!")

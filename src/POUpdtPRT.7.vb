@@ -265,10 +265,8 @@ Partial Public Class POUpdtPRT
             ' again at once and repeat the message).
             If mTable.Rows.Count >= 1 Then
                 cartdesc.Text = IIf(IsDBNull(mTable.Rows(0)("acctdesc")) = True, "", mTable.Rows(0)("acctdesc"))
-            Else
-                If Len(Trim(cartcode.Text)) <> 0 And AddMode >= vbNull Then
-                    MsgBox("Invalid Code, Please re-enter correct one!")
-                End If
+            ElseIf AddMode >= vbNull Then
+                MsgBox("Invalid Code, Please re-enter correct one!")
             End If
         End If
     End Sub
