@@ -138,7 +138,7 @@ Partial Public Class POUpdtPRT
 #End Region
 
 #Region " Form Resize Code "
-    Private Sub OEUpdtSLS_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub POUpdtPRT_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Resize can fire while the panels have no usable size, and any failing assignment is
         ' skipped instead of raising.
         On Error Resume Next          'NOTE: If any error comes at runtime then it will automatically skips the error line and continues from next line

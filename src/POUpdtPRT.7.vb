@@ -142,7 +142,7 @@ Partial Public Class POUpdtPRT
         ' Rows are sorted by expiry date, latest first, then by batch no, MRP, batchid and
         ' sysbatchid.
         mQuery = mQuery & "order by 3 desc,1,2,4,5 "
-        mTable = getData(dsnCompType, dsnCompStr, mQuery)
+        mTable = getdata(dsnCompType, dsnCompStr, mQuery)
         GridStock.DataSource = mTable
         GridStock.Refresh()
         With GridStock
@@ -161,7 +161,7 @@ Partial Public Class POUpdtPRT
         mQuery = mQuery & "where (a.iscancel is null or a.iscancel<=0) "
         mQuery = mQuery & "and (a.inactive is null or a.inactive<=0) "
         mQuery = mQuery & "and a.itemcode=" & Val(itemcode.Text) & " "
-        cTable = getData(dsnCompType, dsnCompStr, mQuery)
+        cTable = getdata(dsnCompType, dsnCompStr, mQuery)
         ' If no active, uncancelled item is found, the packing unit is left as it was.
         If cTable.Rows.Count <= 0 Then
             Exit Sub
@@ -259,7 +259,7 @@ Partial Public Class POUpdtPRT
             Dim mTable As DataTable
             ' Single quotes in the code are doubled so they stay inside the SQL literal.
             mQuery = "Select * from glaccts" & sYearTag & " where brancode=" & Val(brancode.Text) & " and acctcode='" & cartcode.Text.Replace("'", "''") & "' "
-            mTable = getData(dsnCompType, dsnCompStr, mQuery)
+            mTable = getdata(dsnCompType, dsnCompStr, mQuery)
             ' If no account matches in this branch, the description stays blank and, while adding,
             ' a message asks for a correct code (the box is not refocused: that would leave it
             ' again at once and repeat the message).
@@ -271,17 +271,17 @@ Partial Public Class POUpdtPRT
         End If
     End Sub
 
-    Private Sub cmdPrintSLS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click
+    Private Sub cmdPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click
         Me.TabControl1.SelectedTab = TabPage1
         Me.Cursor = Cursors.AppStarting
         Dim RptForm As ShowHTMLRpt
-        Dim txt2Hide As String = ""
-        txt2Hide = ConvertToHtmlFile_with_Images()
+        Dim reportHtml As String = ""
+        reportHtml = ConvertToHtmlFile_with_Images()
         ' The cursor is restored before the modal report opens.
         Me.Cursor = Cursors.Default
         RptForm = New ShowHTMLRpt
         With RptForm
-            .WebBrowser1.DocumentText = txt2Hide
+            .WebBrowser1.DocumentText = reportHtml
             .ShowDialog()
             .Dispose()
         End With
