@@ -86,7 +86,7 @@ Partial Public Class POUpdtPRT
     Private Sub cartamnt_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cartamnt.TextChanged
         ' Totals are recalculated only while adding or editing; after Nothing is assigned AddMode
         ' is 0 and nothing runs.
-        If AddMode >= 1 Then
+        If AddMode >= vbNull Then
             RefrTotal()
         End If
     End Sub
@@ -94,7 +94,7 @@ Partial Public Class POUpdtPRT
 
 #Region " Received From / By Code "
     Private Sub h_corrcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles h_corrcode.Click
-        If AddMode >= 1 Then
+        If AddMode >= vbNull Then
             ' A blank pick (the list closed without a choice) keeps the code already entered.
             Dim FetchCode As String = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
             If Len(Trim(FetchCode)) > 0 Then corrcode.Text = FetchCode
@@ -103,7 +103,7 @@ Partial Public Class POUpdtPRT
     End Sub
 
     Private Sub corrcode_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles corrcode.KeyDown
-        If AddMode >= 1 Then
+        If AddMode >= vbNull Then
             If e.KeyCode = Keys.F2 Then
                 Dim FetchCode As String = HelpShow("acctcode", Me.Name, corrcode.Text, "acctcode", Val(brancode.Text), "")
                 If Len(Trim(FetchCode)) > 0 Then corrcode.Text = FetchCode
@@ -114,7 +114,7 @@ Partial Public Class POUpdtPRT
 
     Private Sub corrcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles corrcode.LostFocus
         Dim mDt As DataTable
-        If AddMode >= 1 Then
+        If AddMode >= vbNull Then
             ' Only the name is cleared up front; address and phone keep their old values unless a
             ' matching account is found.
             prtyname.Text = ""

@@ -57,8 +57,8 @@ Partial Public Class POUpdtPRT
     Private Sub DataGridView1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DataGridView1.Click
         ' Errors such as having no current row are skipped, so a click never raises.
         On Error Resume Next
-        ' AddMode below 1 means view only; picking, editing and F2 are ignored.
-        If AddMode < 1 Then Exit Sub
+        ' AddMode below vbNull means view only; picking, editing and F2 are ignored.
+        If AddMode < vbNull Then Exit Sub
         locacode.Text = DataGridView1.CurrentRow.Cells("locacode").Value
         itemcode.Text = DataGridView1.CurrentRow.Cells("itemcode").Value
         itemdesc.Text = DataGridView1.CurrentRow.Cells("itemdesc").Value
@@ -71,16 +71,16 @@ Partial Public Class POUpdtPRT
         e.Cancel = True
     End Sub
     Private Sub DataGridView1_CellClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
-        If AddMode < 1 Then Exit Sub
+        If AddMode < vbNull Then Exit Sub
         Datagridupdate1(e.RowIndex, False, False)
     End Sub
     Private Sub DataGridView1_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellEndEdit
-        If AddMode < 1 Then Exit Sub
+        If AddMode < vbNull Then Exit Sub
         Datagridupdate1(e.RowIndex, False, True)
     End Sub
 
     Private Sub DataGridView1_KeyDown(sender As Object, e As KeyEventArgs) Handles DataGridView1.KeyDown
-        If AddMode < 1 Then Exit Sub
+        If AddMode < vbNull Then Exit Sub
         Select Case e.KeyCode
             Case Keys.F2
                 ' F2 always passes row 0, not the current row.

@@ -12,7 +12,7 @@ Partial Public Class POUpdtPRT
     Private Sub Datagridupdate1(ByVal M_RowIndex As Double, ByVal MIs_HelpKey As Boolean, ByVal MIsEdit As Boolean)
         ' Nothing runs unless the form is in add or edit mode, the grid is editable and it has at
         ' least one row.
-        If AddMode >= 1 And Not DataGridView1.ReadOnly And DataGridView1.RowCount > 0 Then
+        If AddMode >= vbNull And Not DataGridView1.ReadOnly And DataGridView1.RowCount > 0 Then
             txtMessage.Text = " "
             ' With the help key, the lookup result is written into the cell first, so the
             ' validation below checks the chosen code. Acctcode gets a lookup here but no master

@@ -616,8 +616,8 @@ Partial Public Class POUpdtPRT
         Dim lbatchid As String
 
         ' Guards the whole copy, so a stock row cannot overwrite the invoice line while AddMode is
-        ' below 1.
-        If AddMode >= 1 Then
+        ' below vbNull.
+        If AddMode >= vbNull Then
             ' These resets matter: when a stock cell is DBNull its local keeps this value. The
             ' matching invoice cell is then cleared to blank or zero rather than keeping its
             ' earlier batch details.

@@ -21,8 +21,8 @@ Partial Public Class POUpdtPRT
 
     Private Sub RefrForm()
         ' AddMode holds VariantType constants: vbEmpty (0) means viewing and vbNull (1) means
-        ' adding or editing, so "AddMode >= 1" elsewhere means editing. Fields are cleared when
-        ' viewing, or when adding with no current record (CurRec = vbEmpty).
+        ' adding or editing, so "AddMode >= vbNull" elsewhere means editing. Fields are cleared
+        ' when viewing, or when adding with no current record (CurRec = vbEmpty).
         If (AddMode = vbEmpty Or (AddMode = vbNull And CurRec = vbEmpty)) Then
             isCancel.Visible = False
             txtMessage.Text = ""
@@ -150,60 +150,36 @@ Partial Public Class POUpdtPRT
 
     Private Sub ActiForm()
         TabControl1.SelectedTab = TabPage1
-        ' Header, carton, discount and line controls are editable only while AddMode >= 1. The
-        ' stock lookup panel is shown only then.
-        vochdate.Enabled = IIf(AddMode >= 1, True, False)
-        corrcode.ReadOnly = IIf(AddMode < 1, True, False)
-        h_corrcode.Enabled = IIf(AddMode >= 1, True, False)
-        refno.ReadOnly = IIf(AddMode < 1, True, False)
-        cartcode.ReadOnly = IIf(AddMode < 1, True, False)
-        h_cartcode.Enabled = IIf(AddMode >= 1, True, False)
-        cartamnt.ReadOnly = IIf(AddMode < 1, True, False)
-        txtlocacode.Visible = IIf(AddMode >= 1, True, False)
-        locacode.Visible = IIf(AddMode >= 1, True, False)
-        itemdesc.Visible = IIf(AddMode >= 1, True, False)
-        itemcode.Visible = IIf(AddMode >= 1, True, False)
-        GridStock.Visible = IIf(AddMode >= 1, True, False)
-        txtstockqty.Visible = IIf(AddMode >= 1, True, False)
-        stockqty.Visible = IIf(AddMode >= 1, True, False)
-        remarks.ReadOnly = IIf(AddMode < 1, True, False)
-        txtlocacode.Visible = IIf(AddMode >= 1, True, False)
-        locacode.Visible = IIf(AddMode >= 1, True, False)
-        itemdesc.Visible = IIf(AddMode >= 1, True, False)
-        itemcode.Visible = IIf(AddMode >= 1, True, False)
-        txtstockqty.Visible = IIf(AddMode >= 1, True, False)
-        stockqty.Visible = IIf(AddMode >= 1, True, False)
-        pkngunit.Visible = IIf(AddMode >= 1, True, False)
-        txtlocacode.Visible = IIf(AddMode >= 1, True, False)
-        locacode.Visible = IIf(AddMode >= 1, True, False)
-        itemdesc.Visible = IIf(AddMode >= 1, True, False)
-        itemcode.Visible = IIf(AddMode >= 1, True, False)
-        GridStock.Visible = IIf(AddMode >= 1, True, False)
-        txtstockqty.Visible = IIf(AddMode >= 1, True, False)
-        stockqty.Visible = IIf(AddMode >= 1, True, False)
-        remarks.ReadOnly = IIf(AddMode < 1, True, False)
-        txtlocacode.Visible = IIf(AddMode >= 1, True, False)
-        locacode.Visible = IIf(AddMode >= 1, True, False)
-        itemdesc.Visible = IIf(AddMode >= 1, True, False)
-        itemcode.Visible = IIf(AddMode >= 1, True, False)
-        txtstockqty.Visible = IIf(AddMode >= 1, True, False)
-        stockqty.Visible = IIf(AddMode >= 1, True, False)
-        txtpkngunit.Visible = IIf(AddMode >= 1, True, False)
-        pkngunit.Visible = IIf(AddMode >= 1, True, False)
-        txtpkngunit.Visible = IIf(AddMode >= 1, True, False)
-        txtpkngunit.Visible = IIf(AddMode >= 1, True, False)
-        pkngunit.Visible = IIf(AddMode >= 1, True, False)
+        ' Header, carton, discount and line controls are editable only while AddMode >= vbNull.
+        ' The stock lookup panel is shown only then.
+        vochdate.Enabled = AddMode >= vbNull
+        corrcode.ReadOnly = AddMode < vbNull
+        h_corrcode.Enabled = AddMode >= vbNull
+        refno.ReadOnly = AddMode < vbNull
+        cartcode.ReadOnly = AddMode < vbNull
+        h_cartcode.Enabled = AddMode >= vbNull
+        cartamnt.ReadOnly = AddMode < vbNull
+        txtlocacode.Visible = AddMode >= vbNull
+        locacode.Visible = AddMode >= vbNull
+        itemdesc.Visible = AddMode >= vbNull
+        itemcode.Visible = AddMode >= vbNull
+        GridStock.Visible = AddMode >= vbNull
+        txtstockqty.Visible = AddMode >= vbNull
+        stockqty.Visible = AddMode >= vbNull
+        remarks.ReadOnly = AddMode < vbNull
+        pkngunit.Visible = AddMode >= vbNull
+        txtpkngunit.Visible = AddMode >= vbNull
 
-        DataGridView1.ReadOnly = IIf(AddMode < 1, True, False)
-        BAdd1.Enabled = IIf(AddMode >= 1, True, False)
-        BDel1.Enabled = IIf(AddMode >= 1, True, False)
-        invdisca.ReadOnly = IIf(AddMode < 1, True, False)
-        invdiscp.ReadOnly = IIf(AddMode < 1, True, False)
+        DataGridView1.ReadOnly = AddMode < vbNull
+        BAdd1.Enabled = AddMode >= vbNull
+        BDel1.Enabled = AddMode >= vbNull
+        invdisca.ReadOnly = AddMode < vbNull
+        invdiscp.ReadOnly = AddMode < vbNull
 
         ' With an empty grid, CurrentRow is Nothing. Resume Next lets the stock panel stay blank
         ' instead of raising an error.
         On Error Resume Next
-        If AddMode >= 1 Then
+        If AddMode >= vbNull Then
             locacode.Text = DataGridView1.CurrentRow.Cells("locacode").Value
             itemcode.Text = DataGridView1.CurrentRow.Cells("itemcode").Value
             itemdesc.Text = DataGridView1.CurrentRow.Cells("itemdesc").Value
