@@ -88,9 +88,6 @@ Partial Public Class POUpdtPRT
         misErrors = 0
         mErrMessage = ""
 
-        Dim partdate As String
-
-        partdate = Format(vochdate.Value, "yyyyMMdd")
         Dim chval As Boolean
         ' A False result from ChckPerd stops the save before anything is written.
         chval = ChckPerd(vochdate.Value)
@@ -137,7 +134,7 @@ Partial Public Class POUpdtPRT
         End If
         If Len(Trim(mErrMessage)) <= 0 Then
             mQuery = "Update glmast" & sYearTag & " Set "
-            mQuery = mQuery & "vochdate='" & Format$(vochdate.Value, "yyyy/MM/dd").ToString & "',"
+            mQuery = mQuery & "vochdate='" & Format$(vochdate.Value, "yyyy/MM/dd") & "',"
 
             mQuery = mQuery & "squoteno='',"
 
@@ -238,7 +235,7 @@ Partial Public Class POUpdtPRT
                     mInsStr = mInsStr & "Values(" & Val(brancode.Text) & ",'" & SqlText(vochtype.Text) & "','" & SqlText(vochno.Text) & "',"
                     mInsStr = mInsStr & mtranno & ","
 
-                    mInsStr = mInsStr & "'" & Format$(vochdate.Value, "yyyy/MM/dd").ToString & "',"
+                    mInsStr = mInsStr & "'" & Format$(vochdate.Value, "yyyy/MM/dd") & "',"
 
                     ' A line with no location is written to location 1.
                     If IsDBNull(DataGridView1.Rows(LR).Cells("locacode").Value) = True Then

@@ -13,7 +13,6 @@ Partial Public Class POUpdtPRT
     ''' grid. Nothing is read from the database here, and the markup is returned as one string.
     ''' </summary>
     Private Function ConvertToHtmlFile_with_Images() As String
-        Dim content As String = ""
         Dim html As New StringBuilder()
 
         html.Append("<html xmlns='http://www.w3.org/1999/xhtml'>")
@@ -94,12 +93,6 @@ Partial Public Class POUpdtPRT
         ' The item table has a fixed 16-column layout that every later row in this table follows.
         html.Append("<table width='100%' align='center' border='1px' cellpadding='5' cellspacing='0' ")
         html.Append("style='border: solid 1px Silver; font-size: x-small;'>")
-        Dim fields As String = ""
-        fields = "TRANNO,ITEMCODE,ITEMDESC,ITEMBRAND"
-        fields = UCase(fields)
-        Dim fieldnc As String = ""
-        fieldnc = "TRANNO"
-        fieldnc = UCase(fieldnc)
 
 
         html.Append("<tr align='center' valign='center'>")
@@ -251,36 +244,36 @@ Partial Public Class POUpdtPRT
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
             ' Quantities, rates and percentages use four decimals and money uses two. For example,
             ' 1234.5 prints as 1,234.5000 here and as 1,234.50 in the Amount column.
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("qty").Value)), "#,##0.0000"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("qty").Value), "#,##0.0000"))
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("rate").Value)), "#,##0.0000"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("rate").Value), "#,##0.0000"))
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("amount").Value)), "#,##0.00"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("amount").Value), "#,##0.00"))
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("discpct").Value)), "#,##0.0000"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("discpct").Value), "#,##0.0000"))
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("discamnt").Value)), "#,##0.00"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("discamnt").Value), "#,##0.00"))
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("staxpct").Value)), "#,##0.0000"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("staxpct").Value), "#,##0.0000"))
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("staxamnt").Value)), "#,##0.00"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("staxamnt").Value), "#,##0.00"))
             html.Append("</td>")
 
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((DataGridView1.Rows(ctr).Cells("netamnt").Value)), "#,##0.00"))
+            html.Append(Format(Val(DataGridView1.Rows(ctr).Cells("netamnt").Value), "#,##0.00"))
             html.Append("</td>")
 
             html.Append("</tr>")
@@ -326,7 +319,7 @@ Partial Public Class POUpdtPRT
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
         ' Totals come from the form's total boxes, not from summing the grid rows here. The
         ' printout matches the lines only if those boxes were recalculated after the last edit.
-        html.Append(Format(Val((tqty.Text)), "#,##0.0000"))
+        html.Append(Format(Val(tqty.Text), "#,##0.0000"))
         html.Append("</td>")
 
 
@@ -338,7 +331,7 @@ Partial Public Class POUpdtPRT
         ' Val reads only a leading plain number with a dot as decimal point. It gives 0 for blank
         ' text, and a box holding "1,250.00" would print as 1.00, so the total boxes must hold
         ' unformatted numbers.
-        html.Append(Format(Val((tamount.Text)), "#,##0.00"))
+        html.Append(Format(Val(tamount.Text), "#,##0.00"))
         html.Append("</td>")
 
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
@@ -346,7 +339,7 @@ Partial Public Class POUpdtPRT
         html.Append("</td>")
 
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-        html.Append(Format(Val((tdiscamnt.Text)), "#,##0.00"))
+        html.Append(Format(Val(tdiscamnt.Text), "#,##0.00"))
         html.Append("</td>")
 
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
@@ -354,11 +347,11 @@ Partial Public Class POUpdtPRT
         html.Append("</td>")
 
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-        html.Append(Format(Val((tstaxamnt.Text)), "#,##0.00"))
+        html.Append(Format(Val(tstaxamnt.Text), "#,##0.00"))
         html.Append("</td>")
 
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-        html.Append(Format(Val((tnetamnt.Text)), "#,##0.00"))
+        html.Append(Format(Val(tnetamnt.Text), "#,##0.00"))
         html.Append("</td>")
 
         html.Append("</tr>")
@@ -425,7 +418,7 @@ Partial Public Class POUpdtPRT
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((invdisca.Text)), "#,##0.00"))
+            html.Append(Format(Val(invdisca.Text), "#,##0.00"))
             html.Append("</td>")
 
             html.Append("</tr>")
@@ -489,7 +482,7 @@ Partial Public Class POUpdtPRT
             html.Append("</td>")
 
             html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
-            html.Append(Format(Val((cartamnt.Text)), "#,##0.00"))
+            html.Append(Format(Val(cartamnt.Text), "#,##0.00"))
             html.Append("</td>")
 
             html.Append("</tr>")
@@ -554,7 +547,7 @@ Partial Public Class POUpdtPRT
         html.Append("<td align='right' valign='center' style='border: solid 1px blue;'>")
         ' The bill amount is taken from nnetamnt as it stands; it is not recomputed here from the
         ' net total, discount and cartage.
-        html.Append(Format(Val((nnetamnt.Text)), "#,##0.00"))
+        html.Append(Format(Val(nnetamnt.Text), "#,##0.00"))
         html.Append("</td>")
 
         html.Append("</tr>")
@@ -588,8 +581,7 @@ Partial Public Class POUpdtPRT
         html.Append("<br />")
         html.Append("</body>")
         html.Append("</html>")
-        content = html.ToString()
-        Return content
+        Return html.ToString()
     End Function
 
     Private Sub cmdext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExt.Click

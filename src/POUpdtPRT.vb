@@ -49,7 +49,7 @@ Partial Public Class POUpdtPRT
             If CurRec <= 0 Then
                 If AddMode = vbNull Then
                     vochno.Text = "**NEW**"
-                    vochdate.Value = Format(mCurrDate, sDTDefaultFMT).ToString
+                    vochdate.Value = Format(mCurrDate, sDTDefaultFMT)
                 End If
 
             Else
@@ -67,7 +67,7 @@ Partial Public Class POUpdtPRT
                             ' this label is the cancelled flag that ButtRefr reads later.
                             isCancel.Visible = IIf(IsDBNull(.Item("iscancel")), False, IIf(.Item("iscancel") <= 0, False, True))
                             vochno.Text = IIf(IsDBNull(RecTbl.Rows(0).Item("vochno")), "", RecTbl.Rows(0).Item("vochno"))
-                            vochdate.Value = Format(RecTbl.Rows(0).Item("vochdate"), sDTDefaultFMT).ToString
+                            vochdate.Value = Format(RecTbl.Rows(0).Item("vochdate"), sDTDefaultFMT)
                             corrcode.Text = IIf(IsDBNull(RecTbl.Rows(0).Item("corrcode")), "", RecTbl.Rows(0).Item("corrcode"))
                             prtyname.Text = IIf(IsDBNull(RecTbl.Rows(0).Item("prtyname")), "", RecTbl.Rows(0).Item("prtyname"))
                             address.Text = IIf(IsDBNull(RecTbl.Rows(0).Item("address")), "", RecTbl.Rows(0).Item("address"))
@@ -287,7 +287,6 @@ Partial Public Class POUpdtPRT
 
         Dim TraTbl As DataTable
         If AddMode = vbEmpty Then
-            Dim lOldVouchDate As Date = vochdate.Value
             ' This is the same batch-usage check as in edit. A document whose stock batch has
             ' already been consumed is never cancelled.
             mQuery = "select count(*) as cnt from ictrancns" & sYearTag & " where (iscancel is null or iscancel<=0) and "
