@@ -1,4 +1,4 @@
-''' <summary>Jobs 6, 10, 11 and 12: browse, print, switch branch, close.</summary>
+''' <summary>Browse, print, switch branch and close.</summary>
 Public Class BrowseTests
     ''' <summary>Three saved returns of branch 1 (and others that browsing must pass over).</summary>
     Private Shared Sub AddVouchers()

@@ -1,4 +1,4 @@
-''' <summary>Jobs 2, 3 and 4: document lines, party and cartage accounts, the stock panel.</summary>
+''' <summary>Document lines, party and cartage accounts, the stock panel.</summary>
 Public Class LinesTests
     Private Shared Function Cell(ByVal s As Screen, ByVal row As Integer, ByVal column As String) As Double
         Return Val(s.Form.DataGridView1.Rows(row).Cells(column).Value)

@@ -1,4 +1,4 @@
-''' <summary>Jobs 5, 7, 8 and 9: save, edit and undo, cancel, copy.</summary>
+''' <summary>Save, edit and undo, cancel, copy.</summary>
 Public Class SaveTests
     Private Shared Function Count(ByVal table As String, Optional ByVal condition As String = "1=1") As Integer
         Return CInt(Screen.Query("select count(*) from " & table & " where " & condition).Rows(0)(0))

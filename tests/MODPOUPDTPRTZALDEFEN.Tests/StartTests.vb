@@ -1,4 +1,4 @@
-''' <summary>Job 1: the program's start opens the screen on the configured branch, in view mode.</summary>
+''' <summary>The program's start opens the screen on the configured branch, in view mode.</summary>
 Public Class StartTests
     <Fact>
     Public Sub OpensOnTheConfiguredBranchAsPurchaseReturnsInViewMode()
