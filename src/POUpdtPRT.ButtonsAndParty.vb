@@ -156,7 +156,7 @@ Partial Public Class POUpdtPRT
     End Sub
 #End Region
 
-#Region " D2 Module Functions "
+#Region " Add-Row, Del-Row "
     Private Sub BAdd1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BAdd1.Click
         On Error Resume Next          'NOTE: If any error comes at runtime then it will automatically skips the error line and continues from next line
         With DataGridView1

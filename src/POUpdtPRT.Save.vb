@@ -29,8 +29,8 @@ Partial Public Class POUpdtPRT
         Dim dr1 As DataTable
         Dim mInsStr As String
         Dim LR As Integer
-        Dim mautogen As String
-        Dim mitemdocs As String
+        Dim msysbatchid As String
+        Dim mbatchid As String
 
         ' Reloads party name, address and phone from the account master so the header stores the
         ' master values. If no account matches, the typed values are kept.
@@ -185,7 +185,7 @@ Partial Public Class POUpdtPRT
         End If
 
         mInsStr = ""
-        mitemdocs = ""
+        mbatchid = ""
 
         If Len(Trim(mErrMessage)) <= 0 Then
             mtranno = 0
@@ -207,17 +207,17 @@ Partial Public Class POUpdtPRT
                     ' and so on.
                     mtranno = mtranno + 1
                     ' batchid is the trimmed item code and expiry joined by an underscore.
-                    mitemdocs = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Trim(IIf(IsDBNull(DataGridView1.Rows(LR).Cells("expdate").Value), "", DataGridView1.Rows(LR).Cells("expdate").Value))
+                    mbatchid = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Trim(IIf(IsDBNull(DataGridView1.Rows(LR).Cells("expdate").Value), "", DataGridView1.Rows(LR).Cells("expdate").Value))
 
-                    mautogen = ""
+                    msysbatchid = ""
                     ' An existing system batch id is kept. Otherwise one is built from the item
                     ' code, the current time to the second and the line number.
                     If IsDBNull(DataGridView1.Rows(LR).Cells("sysbatchid").Value) = True Then
-                        mautogen = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddHHmmss") & "_" & mtranno
+                        msysbatchid = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddHHmmss") & "_" & mtranno
                     ElseIf Len(Trim(DataGridView1.Rows(LR).Cells("sysbatchid").Value)) <= 0 Then
-                        mautogen = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddHHmmss") & "_" & mtranno
+                        msysbatchid = Trim(DataGridView1.Rows(LR).Cells("itemcode").Value) & "_" & Format(Now, "yyyyMMddHHmmss") & "_" & mtranno
                     Else
-                        mautogen = Trim(DataGridView1.Rows(LR).Cells("sysbatchid").Value)
+                        msysbatchid = Trim(DataGridView1.Rows(LR).Cells("sysbatchid").Value)
                     End If
 
                     mtranno = mtranno + 1
@@ -286,8 +286,8 @@ Partial Public Class POUpdtPRT
                         mInsStr = mInsStr & "'" & SqlText(Trim(DataGridView1.Rows(LR).Cells("expdate").Value)) & "',"
                     End If
 
-                    mInsStr = mInsStr & "'" & SqlText(Trim(mitemdocs)) & "',"
-                    mInsStr = mInsStr & "'" & SqlText(Trim(mautogen)) & "',"
+                    mInsStr = mInsStr & "'" & SqlText(Trim(mbatchid)) & "',"
+                    mInsStr = mInsStr & "'" & SqlText(Trim(msysbatchid)) & "',"
 
                     If IsDBNull(DataGridView1.Rows(LR).Cells("qty").Value) = True Then
                         mInsStr = mInsStr & "0,"
